@@ -57,8 +57,9 @@ Public Class Files
     Private Function Find(Name As String) As String
         Dim path As String = IO.Path.Combine(driver.Folder, Name)
         If IO.File.Exists(path) Then Return path
-        driver.Utility.AddError(-256, "File name not found: " & Name)
-        Throw New IO.FileNotFoundException("File name not found: " & Name)
+        Dim message As String = "File name not found: " & Name
+        driver.Utility.AddError(-256, message)
+        Throw New IO.FileNotFoundException(message)
     End Function
 End Class
 
