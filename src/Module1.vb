@@ -30,15 +30,13 @@ Module Module1
             Dim actual As Integer
             Dim totalActual As Integer
             Dim fileData() As Byte
-            Dim count As Integer
             Dim i As Integer
             Dim j As Integer
             Dim filename As String
             Dim arrayOfBytesRead() As Byte
             Dim fileSize As Integer
             Dim chunkSize As Integer
-            count = 1024
-            chunkSize = count
+            chunkSize = 1024
             'set the file name variable = to file name e.g. "C:\Program Files\SCPI\setups\default.dlog
             filename = "default.dlog"
             i = 0 'set index of file to 0
