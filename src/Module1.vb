@@ -23,7 +23,6 @@ Module Module1
             ' and the program goes to the Catch block to print the error information. 
             ' If we get to this point it is safe to assume that the driver is initialized.
             ' (If the initialization failed, execution would never reach this point.)
-            Dim initialized As Boolean = session.Initialized
             Console.Write("Done." & vbCrLf)
 
 
